@@ -1,8 +1,8 @@
 Imports CSIMDIForm.SAP2000Form
-Imports CSI
-Imports CSI.Core.UI
-Imports CSI.Core.UI.ViewModelBase
-Imports CSI.CSICommon
+Imports CSICommon = ZENLELIX.ZENLELIXCommon
+Imports ZENLELIX.Core.UI
+Imports ZENLELIX.Core.UI.ViewModelBase
+Imports ZENLELIX.ZENLELIXCommon
 Imports System
 Imports System.Collections.Generic
 Imports System.Collections.ObjectModel
@@ -81,7 +81,7 @@ Public Class AssignFrameHingesViewModel
     End Sub
 
     Public Sub New()
-        MyBase.New(CSI.Core.UI.eViewAction.Undefined)
+        MyBase.New(ZENLELIX.Core.UI.eViewAction.Undefined)
         DoNewActions()
     End Sub
 
@@ -396,9 +396,9 @@ Public Class AssignFrameHingesViewModel
         End Get
     End Property
 
-    Public Overrides ReadOnly Property CSIBridgeHelpTopic() As eCSIBridgeHelpTopic
+    Public Overrides ReadOnly Property ZENLELIXBridgeHelpTopic() As eZENLELIXBridgeHelpTopic
         Get
-            Return eCSIBridgeHelpTopic.FrameHingeAssignment
+            Return eZENLELIXBridgeHelpTopic.FrameHingeAssignment
         End Get
     End Property
 #End Region

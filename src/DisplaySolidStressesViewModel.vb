@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports System.Windows.Controls
-Imports CSI.CSICommon
-Imports CSI.Core.UI
+Imports ZENLELIX.ZENLELIXCommon
+Imports ZENLELIX.Core.UI
 
 Public Class DisplaySolidStressesViewModel
     Inherits ViewModelBaseDisplayWithCaseComboSelection
@@ -531,9 +531,9 @@ Public Class DisplaySolidStressesViewModel
         End Get
     End Property
 
-    Public Overrides ReadOnly Property CSIBridgeHelpTopic As eCSIBridgeHelpTopic
+    Public Overrides ReadOnly Property ZENLELIXBridgeHelpTopic As eZENLELIXBridgeHelpTopic
         Get
-            Return CType(671, eCSIBridgeHelpTopic)
+            Return CType(671, eZENLELIXBridgeHelpTopic)
         End Get
     End Property
 

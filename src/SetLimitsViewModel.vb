@@ -761,7 +761,7 @@ Public Class SetLimitsViewModel
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, ePlane)(Function(obj As SetLimitsViewModel) obj.Plane))
         ' Only the member name is taken from this expression. It matches ApplyToAllWindows on this
         ' class.
-        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayOptionsViewModel, Boolean)(Function(obj As DisplayOptionsViewModel) obj.ApplyToAllWindows))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, Boolean)(Function(obj As SetLimitsViewModel) obj.ApplyToAllWindows))
     End Sub
 #End Region
 

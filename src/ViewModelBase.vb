@@ -4,7 +4,7 @@
 ''' class is MustInherit, so it is only used through derived view models.
 ''' </summary>
 Public MustInherit Class ViewModelBase
-    Inherits CSI.Core.UI.ViewModelBase
+    Inherits ZENLELIX.Core.UI.ViewModelBase
 
 #Region "Colors"
 
@@ -21,8 +21,8 @@ Public MustInherit Class ViewModelBase
     ''' here. The result is Nothing when neither the local branches nor the base know the
     ''' identifier, and callers must handle that.
     ''' </summary>
-    Public Overrides Function GetView(windowEnum As CSI.Core.UI.ClassEnum) As CSI.Core.UI.ViewBase
-        Dim viewBase As CSI.Core.UI.ViewBase = Nothing
+    Public Overrides Function GetView(windowEnum As ZENLELIX.Core.UI.ClassEnum) As ZENLELIX.Core.UI.ViewBase
+        Dim viewBase As ZENLELIX.Core.UI.ViewBase = Nothing
         Dim viewBaseAlreadySeeked As Boolean = False
 
         ' The sign of the identifier's value decides which side is asked first. Moving or dropping

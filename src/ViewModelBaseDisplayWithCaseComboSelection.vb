@@ -1,8 +1,8 @@
 Option Strict On
 
 Imports System.Windows.Controls
-Imports CSI.Core.UI
-Imports CSI.CSICommon
+Imports ZENLELIX.Core.UI
+Imports ZENLELIX.ZENLELIXCommon
 Imports System.ComponentModel
 Imports System.Linq.Expressions
 

@@ -3,7 +3,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 
 Public MustInherit Class ViewSelectBase
-    Inherits ViewBase
+    Inherits ZENLELIX.Core.UI.ViewBase
 
     Public Sub New()
     End Sub
