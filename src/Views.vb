@@ -163,5 +163,4 @@ Public Class LayoutLineShiftView : Inherits ViewBase : End Class
 Public Class LayoutLineHorizontalLayoutDataView : Inherits ViewBase : End Class
 Public Class HorizontalLayoutLineQuickStartView : Inherits ViewBase : End Class
 Public Class VerticalLayoutDataView : Inherits ViewBase : End Class
-Public Class VerticalLayoutQuickStartView : Inherits ViewBase : End Class
 Public Class LayoutPreferencesView : Inherits ViewBase : End Class
