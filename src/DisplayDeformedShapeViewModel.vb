@@ -813,6 +813,10 @@ Public Class DisplayDeformedShapeViewModel
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, Boolean)(Function(obj As DisplayDeformedShapeViewModel) obj.MultiValueTypeIsEnvelope))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, Boolean)(Function(obj As DisplayDeformedShapeViewModel) obj.MultiValueTypeIsSteps))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, eScalingType)(Function(obj As DisplayDeformedShapeViewModel) obj.ScalingType))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, Boolean)(Function(obj As DisplayDeformedShapeViewModel) obj.ScalingTypeAutoSelected))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, Boolean)(Function(obj As DisplayDeformedShapeViewModel) obj.ScalingTypeUserSelected))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, Boolean)(Function(obj As DisplayDeformedShapeViewModel) obj.IsWireShadow))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, Boolean)(Function(obj As DisplayDeformedShapeViewModel) obj.IsCubicCurve))
 
         MoveUpCommand.RaiseCanExecuteChanged()
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplayDeformedShapeViewModel, MoveUpDownCommandDelegate)(Function(obj As DisplayDeformedShapeViewModel) obj.MoveUpCommand))

@@ -30,6 +30,10 @@ Public Class Set2DViewViewModel
         CreateView(ViewEnum.Set2DView, Nothing)
         ' DrawNow draws nothing until this finds the canvas named my2DViewCanvas in the view.
         Me.EnumVisualForCanvas(Me.View, "my2DViewCanvas", my2DViewCanvas)
+        ' The points are re-read and the preview redrawn on every activation.
+        If Not (View Is Nothing) Then
+            AddHandler View.Activated, AddressOf FormActivated
+        End If
 
         ' Handlers are attached to the value objects held now, and any change they report redraws
         ' the preview. An object assigned later through a property setter gets no handler.

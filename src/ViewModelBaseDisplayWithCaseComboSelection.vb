@@ -207,6 +207,8 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       _MultiValueType = value
       OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, eMultiValueType)(Function(obj) obj.MultiValueType))
       OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.MultiValueTypeIsEnvelope))
+      OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.MultiValueTypeIsEnvelopeMax))
+      OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.MultiValueTypeIsEnvelopeMin))
       OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.MultiValueTypeIsSteps))
 
       OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.StagedConstructionEnvelopesSelected))
