@@ -20,7 +20,10 @@ Namespace ZENLELIX.Core.UI
 
 #Region " Fields "
 
-        Protected _View As ViewBase
+        ''' <summary>
+        ''' The view built by CreateView. Typed Object so that this class loads where WPF does not.
+        ''' </summary>
+        Protected _View As Object
         Protected _ActualViewAction As eViewAction = eViewAction.Undefined
 
         ''' <summary>
@@ -46,14 +49,14 @@ Namespace ZENLELIX.Core.UI
 
         Public ReadOnly Property View As ViewBase
             Get
-                Return _View
+                Return CType(_View, ViewBase)
             End Get
         End Property
 
         ''' <summary>
-        ''' True when the view was closed by Cancel, False when it was closed by OK.
+        ''' False once OK closed the view; a view closed any other way counts as cancelled.
         ''' </summary>
-        Public Property ViewCancelled As Boolean
+        Public Property ViewCancelled As Boolean = True
 
         Public ReadOnly Property ModelIsLocked As Boolean
             Get
@@ -100,14 +103,16 @@ Namespace ZENLELIX.Core.UI
 
         ''' <summary>
         ''' Builds the view, makes this its DataContext and, before returning, hands every named
-        ''' TextBox to SetTextBox and every DataGridTemplateColumn to SetDataGridColumn.
+        ''' TextBox to SetTextBox and every DataGridTemplateColumn to SetDataGridColumn, then lays
+        ''' the view's content out.
         ''' </summary>
         Protected Sub CreateView(ByVal windowEnum As ClassEnum, Optional ByVal owner As Window = Nothing)
-            _View = GetView(windowEnum)
-            If _View Is Nothing Then Return
-            If owner IsNot Nothing Then _View.Owner = owner
-            _View.DataContext = Me
-            For Each element As DependencyObject In LogicalDescendants(_View)
+            Dim newView As ViewBase = GetView(windowEnum)
+            _View = newView
+            If newView Is Nothing Then Return
+            If owner IsNot Nothing Then newView.Owner = owner
+            newView.DataContext = Me
+            For Each element As DependencyObject In LogicalDescendants(newView)
                 If TypeOf element Is TextBox Then
                     Dim box As TextBox = CType(element, TextBox)
                     If box.Name <> "" Then SetTextBox(box, box.Name)
@@ -120,6 +125,13 @@ Namespace ZENLELIX.Core.UI
                     Next
                 End If
             Next
+            ' Lays the content out now, so that a view model drawing on a canvas right after
+            ' CreateView reads its real ActualWidth and ActualHeight.
+            Dim content As UIElement = TryCast(newView.Content, UIElement)
+            If content IsNot Nothing Then
+                content.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
+                content.Arrange(New Rect(content.DesiredSize))
+            End If
         End Sub
 
         Private Shared Iterator Function LogicalDescendants(ByVal parent As DependencyObject) As IEnumerable(Of DependencyObject)
@@ -209,8 +221,8 @@ Namespace ZENLELIX.Core.UI
         ''' <summary>
         ''' True when no control of the view has a validation error; otherwise shows the message.
         ''' </summary>
-        Protected Function ValidateView(ByVal view As DependencyObject) As Boolean
-            For Each element As DependencyObject In LogicalDescendants(view)
+        Protected Function ValidateView(ByVal view As Object) As Boolean
+            For Each element As DependencyObject In LogicalDescendants(CType(view, DependencyObject))
                 If System.Windows.Controls.Validation.GetHasError(element) Then
                     ShowViewValidationErrorMessage()
                     Return False
@@ -260,7 +272,7 @@ Namespace ZENLELIX.Core.UI
         End Sub
 
         Private Sub CloseView()
-            If _View IsNot Nothing AndAlso _View.IsLoaded Then _View.Close()
+            If View IsNot Nothing AndAlso View.IsLoaded Then View.Close()
         End Sub
 
 #End Region
