@@ -24,8 +24,6 @@ Public Class AssignFrameEndSkewsView : Inherits ViewBase : End Class
 Public Class AssignFrameOutputStationsView : Inherits ViewBase : End Class
 Public Class AssignFramePDeltaForceView : Inherits ViewBase : End Class
 Public Class AssignFrameTensionCompressionLimitsView : Inherits ViewBase : End Class
-Public Class AssignFrameHingesView : Inherits ViewBase : End Class
-Public Class AssignFrameHingeOverwritesView : Inherits ViewBase : End Class
 Public Class AssignFrameSpringsView : Inherits ViewBase : End Class
 Public Class AssignFrameMassView : Inherits ViewBase : End Class
 Public Class AssignFrameMaterialTemperatureView : Inherits ViewBase : End Class
@@ -35,9 +33,7 @@ Public Class AssignCablePropertiesView : Inherits ViewBase : End Class
 Public Class AssignCablePropertyModifiersView : Inherits ViewBase : End Class
 Public Class AssignCableMaterialOverwritesView : Inherits ViewBase : End Class
 Public Class AssignCableReverseConnectivityView : Inherits ViewBase : End Class
-Public Class AssignCableInsertionPointView : Inherits ViewBase : End Class
 Public Class AssignCableOutputStationsView : Inherits ViewBase : End Class
-Public Class AssignCableMassView : Inherits ViewBase : End Class
 Public Class AssignCableMaterialTemperatureView : Inherits ViewBase : End Class
 Public Class AssignTendonPropertiesView : Inherits ViewBase : End Class
 Public Class AssignTendonLocalAxesView : Inherits ViewBase : End Class
@@ -154,9 +150,7 @@ Public Class DisplayLoadAssignsAreaElementsView : Inherits ViewBase : End Class
 Public Class DisplayLoadAssignsSolidElementsView : Inherits ViewBase : End Class
 Public Class DisplayLoadAssignsLinkElementsView : Inherits ViewBase : End Class
 Public Class DisplayOptionsView : Inherits ViewBase : End Class
-Public Class SetLimitsView : Inherits ViewBase : End Class
 Public Class Set3DViewView : Inherits ViewBase : End Class
-Public Class Set2DViewView : Inherits ViewBase : End Class
 Public Class LayoutLinesView : Inherits ViewBase : End Class
 Public Class LayoutLineDataView : Inherits ViewBase : End Class
 Public Class LayoutLineShiftView : Inherits ViewBase : End Class

@@ -1,0 +1,8 @@
+Public Class AssignCableMassView
+    Inherits ViewBase
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class
