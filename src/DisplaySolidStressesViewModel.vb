@@ -781,6 +781,8 @@ Public Class DisplaySolidStressesViewModel
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, Boolean)(Function(obj) obj.IsNotModalCase))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, Boolean)(Function(obj) obj.MultivaluedGroupBoxEnabled))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, Boolean)(Function(obj) obj.MultiValueTypeIsEnvelope))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, Boolean)(Function(obj) obj.MultiValueTypeIsEnvelopeMax))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, Boolean)(Function(obj) obj.MultiValueTypeIsEnvelopeMin))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, Boolean)(Function(obj) obj.MultiValueTypeIsSteps))
         MoveUpCommand.RaiseCanExecuteChanged()
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of DisplaySolidStressesViewModel, MoveUpDownCommandDelegate)(Function(obj) obj.MoveUpCommand))

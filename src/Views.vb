@@ -110,14 +110,11 @@ Public Class SelectAssignmentJointSupportView : Inherits ViewBase : End Class
 Public Class SelectLinesParallelToView : Inherits ViewBase : End Class
 Public Class SelectLabelsView : Inherits ViewBase : End Class
 Public Class SelectCoordinateRangeView : Inherits ViewBase : End Class
-Public Class DisplayDeformedShapeView : Inherits ViewBase : End Class
-Public Class DisplayJointReactionsView : Inherits ViewBase : End Class
 Public Class DisplaySoilPressureView : Inherits ViewBase : End Class
 Public Class DisplayFrameForcesStressesView : Inherits ViewBase : End Class
 Public Class DisplayShellStressesView : Inherits ViewBase : End Class
 Public Class DisplayPlaneStressesView : Inherits ViewBase : End Class
 Public Class DisplayAsolidStressesView : Inherits ViewBase : End Class
-Public Class DisplaySolidStressesView : Inherits ViewBase : End Class
 Public Class DisplayLinkForcesView : Inherits ViewBase : End Class
 Public Class DisplayVirtualWorkView : Inherits ViewBase : End Class
 Public Class DisplayMiscAssignsJointObjectsView : Inherits ViewBase : End Class

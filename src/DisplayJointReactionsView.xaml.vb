@@ -1,0 +1,8 @@
+Public Class DisplayJointReactionsView
+    Inherits ViewBase
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class
