@@ -102,16 +102,15 @@ Namespace ZENLELIX.Core.UI
         End Function
 
         ''' <summary>
-        ''' Builds the view, makes this its DataContext and, before returning, hands every named
-        ''' TextBox to SetTextBox and every DataGridTemplateColumn to SetDataGridColumn, then lays
-        ''' the view's content out.
+        ''' Builds the view and, before returning, hands every named TextBox to SetTextBox and every
+        ''' DataGridTemplateColumn to SetDataGridColumn, then makes this its DataContext and lays the
+        ''' view's content out.
         ''' </summary>
         Protected Sub CreateView(ByVal windowEnum As ClassEnum, Optional ByVal owner As Window = Nothing)
             Dim newView As ViewBase = GetView(windowEnum)
             _View = newView
             If newView Is Nothing Then Return
             If owner IsNot Nothing Then newView.Owner = owner
-            newView.DataContext = Me
             For Each element As DependencyObject In LogicalDescendants(newView)
                 If TypeOf element Is TextBox Then
                     Dim box As TextBox = CType(element, TextBox)
@@ -125,6 +124,8 @@ Namespace ZENLELIX.Core.UI
                     Next
                 End If
             Next
+            ' The values SetTextBox creates exist before the bindings first read the view model.
+            newView.DataContext = Me
             ' Lays the content out now, so that a view model drawing on a canvas right after
             ' CreateView reads its real ActualWidth and ActualHeight.
             Dim content As UIElement = TryCast(newView.Content, UIElement)
