@@ -46,7 +46,7 @@ Namespace ZENLELIX.Core.UI
         CreateNew = 1
         Assign = 2
         InformationOnly = 3
-        btnNone = 4
+        btnNone = -1
     End Enum
 
     Public Enum eApplyOption
