@@ -309,28 +309,28 @@ Namespace ZENLELIX.Core.UI
         End Class
 
         ''' <summary>
-        ''' A number shown in a text box in the unit of its type; Value is in the host's units.
+        ''' A value shown in a text box with the unit of its type; raises PropertyChanged when it changes.
         ''' </summary>
-        Public Class cValueDouble
+        Public Class cValue(Of T As IEquatable(Of T))
             Implements INotifyPropertyChanged
 
-            Private _Value As Double
+            Private _Value As T
 
             Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
-            Public Sub New(ByVal value As Double, ByVal unitType As cDisplayUnit.eType)
+            Public Sub New(ByVal value As T, ByVal unitType As cDisplayUnit.eType)
                 _Value = value
                 Me.UnitType = unitType
             End Sub
 
             Public ReadOnly Property UnitType As cDisplayUnit.eType
 
-            Public Property Value As Double
+            Public Property Value As T
                 Get
                     Return _Value
                 End Get
-                Set(ByVal value As Double)
-                    If value = _Value Then Return
+                Set(ByVal value As T)
+                    If value.Equals(_Value) Then Return
                     _Value = value
                     Refresh()
                 End Set
@@ -348,39 +348,21 @@ Namespace ZENLELIX.Core.UI
 
         End Class
 
-        ''' <summary>
-        ''' A whole number shown in a text box; Value is in the host's units.
-        ''' </summary>
-        Public Class cValueInteger
-            Implements INotifyPropertyChanged
+        Public Class cValueDouble
+            Inherits cValue(Of Double)
 
-            Private _Value As Integer
-
-            Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
-
-            Public Sub New(ByVal value As Integer, ByVal unitType As cDisplayUnit.eType)
-                _Value = value
-                Me.UnitType = unitType
+            Public Sub New(ByVal value As Double, ByVal unitType As cDisplayUnit.eType)
+                MyBase.New(value, unitType)
             End Sub
 
-            Public ReadOnly Property UnitType As cDisplayUnit.eType
+        End Class
 
-            Public Property Value As Integer
-                Get
-                    Return _Value
-                End Get
-                Set(ByVal value As Integer)
-                    If value = _Value Then Return
-                    _Value = value
-                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Value"))
-                End Set
-            End Property
+        Public Class cValueInteger
+            Inherits cValue(Of Integer)
 
-            Public ReadOnly Property UnitsText As String
-                Get
-                    Return cDisplayUnit.GetUnitsText(UnitType)
-                End Get
-            End Property
+            Public Sub New(ByVal value As Integer, ByVal unitType As cDisplayUnit.eType)
+                MyBase.New(value, unitType)
+            End Sub
 
         End Class
 
