@@ -309,9 +309,9 @@ Namespace ZENLELIX.Core.UI
         End Class
 
         ''' <summary>
-        ''' A value shown in a text box with the unit of its type; raises PropertyChanged when it changes.
+        ''' A value shown in a text box with the unit of its type; raises PropertyChanged when it is set.
         ''' </summary>
-        Public Class cValue(Of T As IEquatable(Of T))
+        Public Class cValue(Of T)
             Implements INotifyPropertyChanged
 
             Private _Value As T
@@ -330,7 +330,8 @@ Namespace ZENLELIX.Core.UI
                     Return _Value
                 End Get
                 Set(ByVal value As T)
-                    If value.Equals(_Value) Then Return
+                    ' Raised on every set: writing the same value again makes its text box show
+                    ' it anew, e.g. after a change of units.
                     _Value = value
                     Refresh()
                 End Set
