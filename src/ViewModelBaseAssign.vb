@@ -1,5 +1,3 @@
-Imports System.Windows
-
 ''' <summary>
 ''' Base view model of the Assign dialogs: the sibling of ViewModelBaseDisplay for dialogs that
 ''' assign to the selected objects. OK applies and closes; OK and Apply are enabled while the
@@ -56,10 +54,7 @@ Public MustInherit Class ViewModelBaseAssign
     Protected Overrides Sub OK()
         If Me._View Is Nothing OrElse Me.ValidateView(Me._View) Then
             Me.Apply(True)
-            MyBase.ViewCancelled = False
-            If Me._View IsNot Nothing Then
-                CType(Me._View, Window).Close()
-            End If
+            MyBase.OK()
         End If
     End Sub
 
