@@ -770,7 +770,9 @@ Public Class SetLimitsViewModel
     ''' If any of the Limit values was changed, redraw background
     ''' </summary>
     Private Sub LimitValueChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
-        DrawBackgroundNow()
+        ' Not while a drawn selection is being set: a half-set box can have its minimum above its
+        ' maximum, and SetSelectionFromDrawing redraws once all its values are set.
+        If Not drawSelection Then DrawBackgroundNow()
     End Sub
 #End Region
 
@@ -1030,7 +1032,6 @@ Public Class SetLimitsViewModel
     Private Sub ForegroundMouseUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
         ' Ignores a release that did not start with a left press on this canvas.
         If drawSelection Then
-            drawSelection = False
             ' The release position is the final corner of the selection.
             GetMouseCoordinates(e, selectionCurrentHoriz, selectionCurrentVert)
 
@@ -1039,6 +1040,7 @@ Public Class SetLimitsViewModel
 
             'set the values
             SetSelectionFromDrawing()
+            drawSelection = False
         End If
     End Sub
 
