@@ -213,7 +213,9 @@ Namespace ZENLELIX.Core.UI
             oneDataGridColumn.IsReadOnly = Not columnInfo.Enabled
             If columnInfo.Enabled Then
                 Dim editor As New FrameworkElementFactory(GetType(TextBox))
-                editor.SetBinding(TextBox.TextProperty, New Binding(propertyName) With {.Mode = BindingMode.TwoWay})
+                ' A trigger of its own, so the edit reaches the row when the box loses focus, e.g. to
+                ' OK or Apply, and not only when the grid commits the row.
+                editor.SetBinding(TextBox.TextProperty, New Binding(propertyName) With {.Mode = BindingMode.TwoWay, .UpdateSourceTrigger = UpdateSourceTrigger.LostFocus})
                 editor.SetValue(TextBox.TextAlignmentProperty, alignment)
                 oneDataGridColumn.CellEditingTemplate = New DataTemplate With {.VisualTree = editor}
             End If
