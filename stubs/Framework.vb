@@ -162,7 +162,8 @@ Namespace ZENLELIX.Core.UI
         End Function
 
         Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-            Dim number = Double.Parse(CStr(value), culture)
+            ' Read in the current culture, the one Convert shows the value in, as the rules check it.
+            Dim number = Double.Parse(CStr(value), NumberFormatInfo.CurrentInfo)
             If TypeOf _Target Is ViewModelBase.cValueDouble Then Return {number, Binding.DoNothing}
             Return {CInt(Math.Round(number)), Binding.DoNothing}
         End Function
@@ -190,7 +191,7 @@ Namespace ZENLELIX.Core.UI
 
         Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As ValidationResult
             Dim number As Double
-            If Not Double.TryParse(CStr(value), NumberStyles.Float, cultureInfo, number) Then Return New ValidationResult(False, "The value must be a number")
+            If Not Double.TryParse(CStr(value), NumberStyles.Float, NumberFormatInfo.CurrentInfo, number) Then Return New ValidationResult(False, "The value must be a number")
             Return ValidationResult.ValidResult
         End Function
 
@@ -204,7 +205,7 @@ Namespace ZENLELIX.Core.UI
 
         Public Overrides Function Validate(value As Object, cultureInfo As CultureInfo) As ValidationResult
             Dim number As Double
-            If Not Double.TryParse(CStr(value), NumberStyles.Float, cultureInfo, number) OrElse number < 0 OrElse number > 360 Then
+            If Not Double.TryParse(CStr(value), NumberStyles.Float, NumberFormatInfo.CurrentInfo, number) OrElse number < 0 OrElse number > 360 Then
                 Return New ValidationResult(False, "The value must be between 0 and 360")
             End If
             Return ValidationResult.ValidResult
