@@ -679,6 +679,7 @@ Public Class SetLimitsViewModel
                                                MinYStructureLimit, _
                                                MinZStructureLimit)
         ' Only the chosen axis pair is overwritten. All sets the six values.
+        writingLimits = True
         Select Case limitsToSet
             Case eSetToStructureLimits.X
                 MinX.Value = MinXStructureLimit
@@ -697,6 +698,7 @@ Public Class SetLimitsViewModel
                 MinZ.Value = MinZStructureLimit
                 MaxZ.Value = MaxZStructureLimit
         End Select
+        writingLimits = False
 
         'redraw background
         DrawBackgroundNow()
@@ -728,6 +730,7 @@ Public Class SetLimitsViewModel
     Private Sub ResetFormToCurrentWindowSettings()
         ' The Value properties are passed ByRef. VB copies the returned values back through their
         ' setters after the call.
+        writingLimits = True
         CallBackDefinitions.GetCurrentWindowLimitsSettings _
             (_MaxX.Value, _
             _MaxY.Value, _
@@ -737,6 +740,7 @@ Public Class SetLimitsViewModel
             _MinZ.Value, _
             _IgnoreLimitSettings, _
             _Plane)
+        writingLimits = False
 
         DoOnPropertyChangedForFormUpdate()
 
@@ -770,9 +774,9 @@ Public Class SetLimitsViewModel
     ''' If any of the Limit values was changed, redraw background
     ''' </summary>
     Private Sub LimitValueChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
-        ' Not while a drawn selection is being set: a half-set box can have its minimum above its
-        ' maximum, and SetSelectionFromDrawing redraws once all its values are set.
-        If Not drawSelection Then DrawBackgroundNow()
+        ' Not while the view model itself writes the limits: a half-set box can have its minimum
+        ' above its maximum, and each writer redraws once all its values are set.
+        If Not writingLimits Then DrawBackgroundNow()
     End Sub
 #End Region
 
@@ -1032,6 +1036,7 @@ Public Class SetLimitsViewModel
     Private Sub ForegroundMouseUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
         ' Ignores a release that did not start with a left press on this canvas.
         If drawSelection Then
+            drawSelection = False
             ' The release position is the final corner of the selection.
             GetMouseCoordinates(e, selectionCurrentHoriz, selectionCurrentVert)
 
@@ -1040,7 +1045,6 @@ Public Class SetLimitsViewModel
 
             'set the values
             SetSelectionFromDrawing()
-            drawSelection = False
         End If
     End Sub
 
@@ -1192,6 +1196,7 @@ Public Class SetLimitsViewModel
         End If
 
         'assuming global coordinate system, we can update Xmin, Xmax, Ymin, Ymax, Zmin and Zmax
+        writingLimits = True
         Select Case Plane
             ' On the second axis Finish is the minimum and Start the maximum. The third axis is
             ' left unchanged.
@@ -1211,6 +1216,7 @@ Public Class SetLimitsViewModel
                 _MinZ.Value = humanCoord2Finish
                 _MaxZ.Value = humanCoord2Start
         End Select
+        writingLimits = False
 
         ' The fields were set directly, so the bindings are notified here.
         DoOnPropertyChangedForFormUpdate()
@@ -1295,6 +1301,11 @@ Public Class SetLimitsViewModel
     Private xMin As Double, yMin As Double, zMin As Double
     'used to draw in the background
     Private drawScalefactor As Double, drawLeft As Double, drawTop As Double, drawWidth As Double, drawHeight As Double
+    ''' <summary>
+    ''' True while the view model itself writes the limits one by one, so LimitValueChanged does
+    ''' not redraw a half-set box. Each writer redraws at its end.
+    ''' </summary>
+    Private writingLimits As Boolean
     'used to draw a selection on the ForegroundCanvas
     Private drawSelection As Boolean
     Private selectionStartHoriz As Double
