@@ -611,6 +611,7 @@ Public Class SetLimitsViewModel
                                                    MinYStructureLimit, _
                                                    MinZStructureLimit)
 
+            writingLimits = True
             If XAllLimits Then
                 _MaxX.Value = MaxXStructureLimit
                 _MinX.Value = MinXStructureLimit
@@ -623,6 +624,7 @@ Public Class SetLimitsViewModel
                 _MaxZ.Value = MaxZStructureLimit
                 _MinZ.Value = MinZStructureLimit
             End If
+            writingLimits = False
             DoOnPropertyChangedForFormUpdate()
         End If
 
