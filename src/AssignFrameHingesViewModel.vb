@@ -906,8 +906,8 @@ Public Class AssignFrameHingesViewModel
             Case "RelativeDistance"
                 SetDataGridTextColumnBinding(oneDataGridColumn, _
                                  propertyName, _
-                                 GetType(S_Hinge), _
-                                 CSICommon.cReflectionHelper.GetPropertyName(Of S_Hinge,Double)(Function(obj) obj.drel), _
+                                 GetType(AssignFrameHingesViewModel.cFrameHingeAssignRow), _
+                                 CSICommon.cReflectionHelper.GetPropertyName(Of AssignFrameHingesViewModel.cFrameHingeAssignRow,Double)(Function(obj) obj.RelativeDistance), _
                                  RelativeDistanceInfo, _
                                  "Relative Distance")
                 Return True

@@ -207,7 +207,7 @@ Namespace ZENLELIX.Core.UI
             columnInfo = New cDataGridColumnInfo(propertyName, header, UnitTypeAttribute.Of(rowType.GetMember(rowProperty)(0)), enabledStatus <> eEnabledStatus.False)
             oneDataGridColumn.Header = header
             Dim cell As New FrameworkElementFactory(GetType(TextBlock))
-            cell.SetBinding(TextBlock.TextProperty, New Binding(propertyName))
+            cell.SetBinding(TextBlock.TextProperty, New Binding(rowProperty))
             cell.SetValue(TextBlock.TextAlignmentProperty, alignment)
             oneDataGridColumn.CellTemplate = New DataTemplate With {.VisualTree = cell}
             oneDataGridColumn.IsReadOnly = Not columnInfo.Enabled
@@ -215,7 +215,7 @@ Namespace ZENLELIX.Core.UI
                 Dim editor As New FrameworkElementFactory(GetType(TextBox))
                 ' A trigger of its own, so the edit reaches the row when the box loses focus, e.g. to
                 ' OK or Apply, and not only when the grid commits the row.
-                editor.SetBinding(TextBox.TextProperty, New Binding(propertyName) With {.Mode = BindingMode.TwoWay, .UpdateSourceTrigger = UpdateSourceTrigger.LostFocus})
+                editor.SetBinding(TextBox.TextProperty, New Binding(rowProperty) With {.Mode = BindingMode.TwoWay, .UpdateSourceTrigger = UpdateSourceTrigger.LostFocus})
                 editor.SetValue(TextBox.TextAlignmentProperty, alignment)
                 oneDataGridColumn.CellEditingTemplate = New DataTemplate With {.VisualTree = editor}
             End If
