@@ -899,10 +899,8 @@ Public Class DisplayDeformedShapeViewModel
             Select Case SAPData.AnalysisCase(caseNumber).casetype
                 Case eCaseType.LinStatic, eCaseType.NLStatic, eCaseType.NonLinear, eCaseType.Movingload, eCaseType.Buckling
                     _StepNumber.Value = currentStepNumber
-                ' For response spectrum cases the mode number comes from the shared
-                ' SavedModeNumber, not from the window's step number.
+                ' For response spectrum cases the window's step number is the mode it shows.
                 Case eCaseType.ResponseSpectrum, eCaseType.RespCombo
-                    currentStepNumber = SavedModeNumber
                     _ModeNumber.Value = currentStepNumber
                 Case eCaseType.Modal, eCaseType.LinModHist, eCaseType.NLModalFNA, eCaseType.NLModFNA
                     ' This is the reverse of the ConvertCaseXToStepNumber mapping used in

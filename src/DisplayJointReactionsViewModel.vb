@@ -458,9 +458,7 @@ Public Class DisplayJointReactionsViewModel
                     Case 1, 2, 4, 9, 13
                         _StepNumber.Value = CurrentStep
                     Case 3, 10
-                        ' For case types 3 and 10, the mode comes from SavedModeNumber, not
-                        ' from the window's step.
-                        CurrentStep = SavedModeNumber
+                        ' For case types 3 and 10, the window's step is the mode it shows.
                         _ModeNumber.Value = CurrentStep
                     Case 5, 6, 7, 8
                         ' For example, the window's CurrentStep 5 on a type 5 to 8 case

@@ -863,7 +863,6 @@ Public Class DisplaySolidStressesViewModel
                     Case 1, 2, 4, 9, 13
                         _StepNumber.Value = StepNumber
                     Case 3, 10
-                        StepNumber = SavedModeNumber
                         _ModeNumber.Value = StepNumber
                     Case 5, 6, 7, 8
                         _TimeStep.Value = CallBackDefinitions.ConvertCaseStepNumberToX(casenum, StepNumber)
