@@ -866,6 +866,13 @@ Public Class SetLimitsViewModel
             End Select
         End If
 
+        ' A minimum typed above its maximum: the box is drawn between the two values.
+        Dim orderedMin1 As Double = Math.Min(drawLimitsMin1, drawLimitsMax1), orderedMin2 As Double = Math.Min(drawLimitsMin2, drawLimitsMax2)
+        drawLimitsMax1 = Math.Max(drawLimitsMin1, drawLimitsMax1)
+        drawLimitsMax2 = Math.Max(drawLimitsMin2, drawLimitsMax2)
+        drawLimitsMin1 = orderedMin1
+        drawLimitsMin2 = orderedMin2
+
         'resizeable and with a border
         If drawLimitsMax1 > maxDraw1 Then maxDraw1 = drawLimitsMax1
         ' Each axis range is widened to include the limits, so the red box stays inside the canvas
