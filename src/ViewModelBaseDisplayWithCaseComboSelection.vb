@@ -399,9 +399,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       Return SteadyStateCaseSelected AndAlso _SteadyStateType = eSteadyStateType.Magnitude
     End Get
     Set(ByVal value As Boolean)
-      ' A write only takes effect while SteadyStateCaseSelected is True. Otherwise it is dropped
-      ' and no notice is raised.
-      If (SteadyStateCaseSelected) Then
+      ' Only a check (True) takes effect, and only while SteadyStateCaseSelected is True.
+      ' Otherwise the write is dropped and no notice is raised.
+      If (SteadyStateCaseSelected AndAlso value) Then
         _SteadyStateType = eSteadyStateType.Magnitude
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, eSteadyStateType)(Function(obj) obj.SteadyStateType))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.SteadyStateMagnitudeSelected))
@@ -415,7 +415,7 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       Return SteadyStateCaseSelected AndAlso _SteadyStateType = eSteadyStateType.PhaseAngle
     End Get
     Set(ByVal value As Boolean)
-      If (SteadyStateCaseSelected) Then
+      If (SteadyStateCaseSelected AndAlso value) Then
         _SteadyStateType = eSteadyStateType.PhaseAngle
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, eSteadyStateType)(Function(obj) obj.SteadyStateType))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, Boolean)(Function(obj) obj.SteadyStateMagnitudeSelected))
@@ -1082,7 +1082,7 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
     If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0) Then
       Dim stepIndex As Integer
       Select Case SAPData.AnalysisCase(newCase).casetype
-        Case 1, 2, 4, 9, 13
+        Case 1, 2, 4, 9, 13, 14
           ' Step and mode values are used directly as step indices. Example: with j1Step 1 and
           ' j2Step 10, moving up from 10 gives 11, which the next two lines clamp back to 10.
           _StepNumber.Value += offset
