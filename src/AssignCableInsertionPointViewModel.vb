@@ -309,11 +309,13 @@ Public Class AssignCableInsertionPointViewModel
     End Sub
 
     ''' <summary>
-    ''' Reselects the current name if it is still listed, else the first entry.
+    ''' Reselects the current name if it is still listed, else the first entry, and maps the
+    ''' selection to its index in the changed list.
     ''' </summary>
     Private Sub CoordSystemsChanged()
         'coord systems changed from other viewmodel/forms and current lists need to be updated
         UpdateCSysNameList(_SelectedCSysName)  ' use same name for callbacks and to save any current selection
+        CSysWasChanged()
     End Sub
 
     ''' <summary>
