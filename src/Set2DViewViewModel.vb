@@ -33,6 +33,8 @@ Public Class Set2DViewViewModel
         ' The points are re-read and the preview redrawn on every activation.
         If Not (View Is Nothing) Then
             AddHandler View.Activated, AddressOf FormActivated
+            ' A closed dialog no longer follows the present coordinate system.
+            AddHandler View.Closed, Sub() RemoveHandler PresentCoordSystemChanged, AddressOf PresentCoordSystemWasChanged
         End If
 
         ' Handlers are attached to the value objects held now, and any change they report redraws

@@ -466,6 +466,8 @@ Public Class SetLimitsViewModel
             ' The dialog is refreshed on every activation, so model changes made while it was
             ' inactive show up.
             AddHandler CType(View, Window).Activated, AddressOf FormActivated
+            ' A closed dialog no longer follows the present coordinate system.
+            AddHandler CType(View, Window).Closed, Sub() RemoveHandler ViewModelBase.PresentCoordSystemChanged, AddressOf PresentCoordSystemWasChanged
         End If
         'call to update internal strings, Apply, and OK CanExecute
         FormActivated(Nothing, Nothing)
