@@ -718,13 +718,19 @@ Public Class Set2DViewViewModel
                     YmaxDouble = yMax
                     XminDouble = xMin
                     YminDouble = yMin
-                    ' Here the cut line is vertical, so the horizontal range widens instead.
-                    If _X.Value < XminDouble Then
-                        XminDouble = _X.Value
-                    End If
+                    ' Here the cut line is vertical, so the horizontal range widens instead. In a
+                    ' cylindrical system the cut is the circle of radius R, so both ranges widen to it.
+                    If _IsCylindricalCoordSystem Then
+                        XminDouble = Math.Min(XminDouble, -_R.Value) : XmaxDouble = Math.Max(XmaxDouble, _R.Value)
+                        YminDouble = Math.Min(YminDouble, -_R.Value) : YmaxDouble = Math.Max(YmaxDouble, _R.Value)
+                    Else
+                        If _X.Value < XminDouble Then
+                            XminDouble = _X.Value
+                        End If
 
-                    If _X.Value > XmaxDouble Then
-                        XmaxDouble = _X.Value
+                        If _X.Value > XmaxDouble Then
+                            XmaxDouble = _X.Value
+                        End If
                     End If
             End Select
 
