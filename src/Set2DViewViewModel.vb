@@ -471,9 +471,9 @@ Public Class Set2DViewViewModel
         ' freshly read points.
         DoOnPropertyChangedForFormUpdate()  'Redraws everything
         ApplyCommand.RaiseCanExecuteChanged()
-        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, SetLimitsViewModel.ApplyCommandDelegate)(Function(obj) obj.ApplyCommand))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of Set2DViewViewModel, ApplyCommandDelegate)(Function(obj) obj.ApplyCommand))
         OKCommand.RaiseCanExecuteChanged()
-        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, ZENLELIX.Core.UI.ViewModelBase.DelegateCommand)(Function(obj) obj.OKCommand))
+        OnPropertyChanged(cReflectionHelper.GetPropertyName(Of Set2DViewViewModel, ZENLELIX.Core.UI.ViewModelBase.DelegateCommand)(Function(obj) obj.OKCommand))
 
         GetPointCoordinatesInCurrentCsys()  'Done whenever form is activated, to be sure points did not move in present coordinate system
         DrawNow()
@@ -671,8 +671,6 @@ Public Class Set2DViewViewModel
 
             Dim size As Integer = 10
             Dim r2 As Integer = 3
-
-            Dim textstring As String = ""
 
             ' The preview looks across the chosen plane, so the cut shows as a line. X-Y is
             ' previewed as X against Z with a horizontal line at Z. X-Z is previewed as X against
@@ -913,7 +911,7 @@ Public Class Set2DViewViewModel
             line.X1 = newleft + h : line.Y1 = newtop : line.X2 = line.X1 - d1 : line.Y2 = line.Y1 - d2
             my2DViewCanvas.Children.Add(line)
             Dim text As System.Windows.Controls.TextBlock
-            text = New System.Windows.Controls.TextBlock : textstring = Ah : text.Text = textstring
+            text = New System.Windows.Controls.TextBlock : text.Text = Ah
             text.Foreground = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.Cyan)
             text.FontFamily = New System.Windows.Media.FontFamily("Arial")
             text.FontWeight = System.Windows.FontWeights.Bold
@@ -933,7 +931,7 @@ Public Class Set2DViewViewModel
             line = New System.Windows.Shapes.Line : line.Stroke = System.Windows.Media.Brushes.Cyan : line.StrokeThickness = 2
             line.X1 = newleft : line.Y1 = newtop - h : line.X2 = line.X1 - d2 : line.Y2 = line.Y1 + d1
             my2DViewCanvas.Children.Add(line)
-            text = New System.Windows.Controls.TextBlock : textstring = Av : text.Text = textstring
+            text = New System.Windows.Controls.TextBlock : text.Text = Av
             text.Foreground = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.Cyan)
             text.FontFamily = New System.Windows.Media.FontFamily("Arial")
             text.FontWeight = System.Windows.FontWeights.Bold
