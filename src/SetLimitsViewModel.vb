@@ -465,9 +465,9 @@ Public Class SetLimitsViewModel
         If Not (View Is Nothing) Then
             ' The dialog is refreshed on every activation, so model changes made while it was
             ' inactive show up.
-            AddHandler CType(View, Window).Activated, AddressOf FormActivated
+            AddHandler View.Activated, AddressOf FormActivated
             ' A closed dialog no longer follows the present coordinate system.
-            AddHandler CType(View, Window).Closed, Sub() RemoveHandler ViewModelBase.PresentCoordSystemChanged, AddressOf PresentCoordSystemWasChanged
+            AddHandler View.Closed, Sub() RemoveHandler ViewModelBase.PresentCoordSystemChanged, AddressOf PresentCoordSystemWasChanged
         End If
         'call to update internal strings, Apply, and OK CanExecute
         FormActivated(Nothing, Nothing)
@@ -767,8 +767,6 @@ Public Class SetLimitsViewModel
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, cValueDouble)(Function(obj As SetLimitsViewModel) obj.MaxZ))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, Boolean)(Function(obj As SetLimitsViewModel) obj.IgnoreLimitSettings))
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, ePlane)(Function(obj As SetLimitsViewModel) obj.Plane))
-        ' Only the member name is taken from this expression. It matches ApplyToAllWindows on this
-        ' class.
         OnPropertyChanged(cReflectionHelper.GetPropertyName(Of SetLimitsViewModel, Boolean)(Function(obj As SetLimitsViewModel) obj.ApplyToAllWindows))
     End Sub
 #End Region
@@ -949,9 +947,9 @@ Public Class SetLimitsViewModel
         thisRectangle.Height = (drawLimitsMax2 - drawLimitsMin2) / drawScalefactor + 2 * ellipseRadius
         width1 = (drawLimitsMin1 - drawLeft) / drawWidth
         ' The box's top is the maximum of the second axis, because of the flipped vertical axis.
-        Dim height2_2 As Double = (drawTop - drawLimitsMax2) / drawHeight
+        Dim boxHeight2 As Double = (drawTop - drawLimitsMax2) / drawHeight
         left1 = width1 * myBackgroundCanvas.ActualWidth
-        top1 = height2_2 * myBackgroundCanvas.ActualHeight
+        top1 = boxHeight2 * myBackgroundCanvas.ActualHeight
         Canvas.SetLeft(thisRectangle, left1 - ellipseRadius)
         Canvas.SetTop(thisRectangle, top1 - ellipseRadius)
         myBackgroundCanvas.Children.Add(thisRectangle)
@@ -1078,11 +1076,11 @@ Public Class SetLimitsViewModel
             Dim thisRectangle As New Rectangle()
             thisRectangle.Stroke = Brushes.Black
             thisRectangle.StrokeThickness = 1
-            Dim thisDoubleColletion As New DoubleCollection
+            Dim thisDoubleCollection As New DoubleCollection
             ' Dash of 2 and gap of 4, in units of the stroke thickness.
-            thisDoubleColletion.Add(2)
-            thisDoubleColletion.Add(4)
-            thisRectangle.StrokeDashArray = thisDoubleColletion
+            thisDoubleCollection.Add(2)
+            thisDoubleCollection.Add(4)
+            thisRectangle.StrokeDashArray = thisDoubleCollection
             thisRectangle.Width = Math.Abs(selectionCurrentHoriz - selectionStartHoriz)
             thisRectangle.Height = Math.Abs(selectionCurrentVert - selectionStartVert)
             Canvas.SetLeft(thisRectangle, left)
