@@ -79,7 +79,7 @@ Public Class DisplayDeformedShapeViewModel
     ''' restored on every new instance.
     ''' </summary>
     Public Sub New()
-        MyBase.New(CType(-1, eViewAction))
+        MyBase.New(eViewAction.None)
         DoNewActions()
     End Sub
 

@@ -60,7 +60,7 @@ Public Class DisplayJointReactionsViewModel
     Private Shared SavedDisplayType As eDisplayType = eDisplayType.Arrows
 
     Public Sub New()
-        MyBase.New(CType(-1, eViewAction))
+        MyBase.New(eViewAction.None)
         DoNewActions()
     End Sub
 

@@ -44,7 +44,7 @@ Public Class DisplaySolidStressesViewModel
     Private _FormIsLoading As Boolean = True
 
     Public Sub New()
-        MyBase.New(CType(-1, eViewAction))
+        MyBase.New(eViewAction.None)
         DoNewActions()
     End Sub
 

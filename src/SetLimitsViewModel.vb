@@ -416,8 +416,8 @@ Public Class SetLimitsViewModel
     ''' Default constructor (view action new)
     ''' </summary>
     Public Sub New()
-        'Set the ViewAction as -1. Call the parent constructor and set view action
-        MyBase.New(CType(-1, eViewAction))
+        'Set the ViewAction as None. Call the parent constructor and set view action
+        MyBase.New(eViewAction.None)
         'Set the initial view action for this view model.
         DoNewActions()
     End Sub
