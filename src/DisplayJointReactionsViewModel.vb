@@ -254,8 +254,8 @@ Public Class DisplayJointReactionsViewModel
     ''' With no view, validation is skipped.
     ''' </summary>
     Protected Overrides Sub Apply(Optional ByVal fromOK As Boolean = False)
-        Dim CaseOrStepNum As Integer
-        Dim iCaseOrStepType As Integer
+        Dim caseNumber As Integer
+        Dim comboNumber As Integer
         Dim stepNumber As Integer
         If (_View Is Nothing OrElse ValidateView(_View)) Then
             ' Step numbers are checked before SaveSharedData so that only checked values reach
@@ -267,26 +267,26 @@ Public Class DisplayJointReactionsViewModel
             If Not SavedSelectedCaseComboName Is Nothing Then
                 If SavedSelectedCaseComboName <> "" Then
                     Dim isPhaseAngle As Boolean = SavedSteadyStateType = eSteadyStateType.PhaseAngle
-                    ' Step 1 is sent for combos (iCaseOrStepType not 0), for any multi-value
+                    ' Step 1 is sent for combos (comboNumber not 0), for any multi-value
                     ' type other than Steps, and for case types not listed below.
                     stepNumber = 1
-                    If CallBackDefinitions.GetCaseOrCombo.Invoke(SavedSelectedCaseComboName, CaseOrStepNum, iCaseOrStepType) Then
-                        If SavedMultiValueType = eMultiValueType.Steps AndAlso iCaseOrStepType = 0 Then
+                    If CallBackDefinitions.GetCaseOrCombo.Invoke(SavedSelectedCaseComboName, caseNumber, comboNumber) Then
+                        If SavedMultiValueType = eMultiValueType.Steps AndAlso comboNumber = 0 Then
                             ' Case types 1, 2, 4, 9 and 13 use the step number as entered, and
                             ' 3 and 10 use the mode number. The remaining types hold an x
                             ' value (time, frequency or RMS) that the callback maps to a step
                             ' number.
-                            Select Case SAPData.AnalysisCase(CaseOrStepNum).casetype
+                            Select Case SAPData.AnalysisCase(caseNumber).casetype
                                 Case 1, 2, 4, 9, 13
                                     stepNumber = SavedStepNumber
                                 Case 3, 10
                                     stepNumber = SavedModeNumber
                                 Case 5, 6, 7, 8
-                                    stepNumber = CallBackDefinitions.ConvertCaseXToStepNumber.Invoke(CaseOrStepNum, SavedTimeStep)
+                                    stepNumber = CallBackDefinitions.ConvertCaseXToStepNumber.Invoke(caseNumber, SavedTimeStep)
                                 Case 11
-                                    stepNumber = CallBackDefinitions.ConvertCaseXToStepNumber.Invoke(CaseOrStepNum, SavedFrequency)
+                                    stepNumber = CallBackDefinitions.ConvertCaseXToStepNumber.Invoke(caseNumber, SavedFrequency)
                                 Case 12
-                                    stepNumber = CallBackDefinitions.ConvertCaseXToStepNumber.Invoke(CaseOrStepNum, SavedRMS)
+                                    stepNumber = CallBackDefinitions.ConvertCaseXToStepNumber.Invoke(caseNumber, SavedRMS)
                             End Select
                         End If
                         ' If GetCaseOrCombo returns False, no display call is made and the
@@ -448,13 +448,13 @@ Public Class DisplayJointReactionsViewModel
         _TimeStep.Value = 0
         _Frequency.Value = 0
         _RMS.Value = 0
-        Dim CaseOrStepNum As Integer
-        Dim iCaseOrStepType As Integer
+        Dim caseNumber As Integer
+        Dim comboNumber As Integer
         ' Unlike Apply, this does not check for multi-value type Steps. If the name is not
         ' found or is a combo, every step, mode and x value stays at its default.
-        If CallBackDefinitions.GetCaseOrCombo.Invoke(_SelectedCaseComboName, CaseOrStepNum, iCaseOrStepType) Then
-            If iCaseOrStepType = 0 Then
-                Select Case SAPData.AnalysisCase(CaseOrStepNum).casetype
+        If CallBackDefinitions.GetCaseOrCombo.Invoke(_SelectedCaseComboName, caseNumber, comboNumber) Then
+            If comboNumber = 0 Then
+                Select Case SAPData.AnalysisCase(caseNumber).casetype
                     Case 1, 2, 4, 9, 13
                         _StepNumber.Value = CurrentStep
                     Case 3, 10
@@ -463,11 +463,11 @@ Public Class DisplayJointReactionsViewModel
                     Case 5, 6, 7, 8
                         ' For example, the window's CurrentStep 5 on a type 5 to 8 case
                         ' becomes the time value of step 5 in the TimeStep box.
-                        _TimeStep.Value = CallBackDefinitions.ConvertCaseStepNumberToX.Invoke(CaseOrStepNum, CurrentStep)
+                        _TimeStep.Value = CallBackDefinitions.ConvertCaseStepNumberToX.Invoke(caseNumber, CurrentStep)
                     Case 11
-                        _Frequency.Value = CallBackDefinitions.ConvertCaseStepNumberToX.Invoke(CaseOrStepNum, CurrentStep)
+                        _Frequency.Value = CallBackDefinitions.ConvertCaseStepNumberToX.Invoke(caseNumber, CurrentStep)
                     Case 12
-                        _RMS.Value = CallBackDefinitions.ConvertCaseStepNumberToX.Invoke(CaseOrStepNum, CurrentStep)
+                        _RMS.Value = CallBackDefinitions.ConvertCaseStepNumberToX.Invoke(caseNumber, CurrentStep)
                 End Select
             End If
         End If
@@ -479,8 +479,6 @@ Public Class DisplayJointReactionsViewModel
     Public Overloads Overrides Function SetTextBox(ByRef oneTextBox As System.Windows.Controls.TextBox, ByVal propertyName As String) As Boolean
         ' A Nothing text box returns False without reaching the base class.
         If (oneTextBox Is Nothing) Then Return False
-        Dim selfType As System.Type = GetType(DisplayJointReactionsViewModel)
-        propertyName = propertyName
         Return MyBase.SetTextBox(oneTextBox, propertyName)
     End Function
 

@@ -274,12 +274,12 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       _StepNumber = value
 
       Dim newCase As Integer
-      Dim newStep As Integer
-      ' This only applies to analysis cases (newStep = 0). The typed value is converted to a
+      Dim comboNumber As Integer
+      ' This only applies to analysis cases (comboNumber = 0). The typed value is converted to a
       ' step index and back, so the stored value snaps to one the case has output for. The field
       ' is assigned first so that Me.StepNumber reads the new instance; writing .Value on it
       ' does not re-enter this setter.
-      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 Then
+      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 Then
         Dim stepIndex = CallBackDefinitions.ConvertCaseXToStepNumber(newCase, Me.StepNumber.Value)
         ' CInt rounds the converted value to an integer.
         Me.StepNumber.Value = CInt(CallBackDefinitions.ConvertCaseStepNumberToX(newCase, stepIndex))
@@ -301,9 +301,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       _ModeNumber = value
 
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       ' Same snapping as in StepNumber, applied to the mode number.
-      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 Then
+      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 Then
         Dim stepIndex = CallBackDefinitions.ConvertCaseXToStepNumber(newCase, Me.ModeNumber.Value)
         Me.ModeNumber.Value = CInt(CallBackDefinitions.ConvertCaseStepNumberToX(newCase, stepIndex))
       End If
@@ -324,10 +324,10 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       _TimeStep = value
 
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       ' Same snapping as in StepNumber, but the converted value is kept as a Double without
       ' rounding.
-      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 Then
+      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 Then
         Dim stepIndex = CallBackDefinitions.ConvertCaseXToStepNumber(newCase, Me.TimeStep.Value)
         Me.TimeStep.Value = CallBackDefinitions.ConvertCaseStepNumberToX(newCase, stepIndex)
       End If
@@ -348,9 +348,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       _Frequency = value
 
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       ' Same snapping as in TimeStep.
-      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 Then
+      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 Then
         Dim stepIndex = CallBackDefinitions.ConvertCaseXToStepNumber(newCase, Me.Frequency.Value)
         Me.Frequency.Value = CallBackDefinitions.ConvertCaseStepNumberToX(newCase, stepIndex)
       End If
@@ -371,9 +371,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       _RMS = value
 
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       ' Same snapping as in TimeStep.
-      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 Then
+      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 Then
         Dim stepIndex = CallBackDefinitions.ConvertCaseXToStepNumber(newCase, Me.RMS.Value)
         Me.RMS.Value = CallBackDefinitions.ConvertCaseStepNumberToX(newCase, stepIndex)
       End If
@@ -385,8 +385,8 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property SteadyStateCaseSelected() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 AndAlso _
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 AndAlso _
               SAPData.AnalysisCase(newCase).casetype = 11) Then
         Return True
       End If
@@ -427,9 +427,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property StagedConstructionCaseSelected() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       ' This is the same test as in StepNumberPropertyChanged; keep the two in sync.
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 AndAlso _
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 AndAlso _
               SAPData.AnalysisCase(newCase).casetype = 2 AndAlso _
               SAPData.AnalysisCase(newCase).atype = 3) Then
         Return True
@@ -453,10 +453,10 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsMultivalued() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
-          ' For an analysis case the index goes into SAPData.AnalysisCase. When newStep is not
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
+          ' For an analysis case the index goes into SAPData.AnalysisCase. When comboNumber is not
           ' zero, newCase indexes SAPData.Combo instead.
           Select Case SAPData.AnalysisCase(newCase).casetype
             Case 2, 13
@@ -478,9 +478,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property MultivaluedGroupBoxEnabled() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) Then
-        If newStep = 0 Then
+      Dim comboNumber As Integer
+      If CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) Then
+        If comboNumber = 0 Then
           ' A combo always leaves the group disabled, even when IsMultivalued is True for it.
           Return (Me.IsMultivalued() AndAlso Me.CaseOrComboExists())
         End If
@@ -493,10 +493,10 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsEnvelopes() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       If (Me.IsMultivalued) Then
-        If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-          If (newStep = 0) Then
+        If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+          If (comboNumber = 0) Then
             Select Case SAPData.AnalysisCase(newCase).casetype
               ' Case type 3 is never offered envelopes, even when it is multivalued.
               Case 3
@@ -517,9 +517,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsStepNumber() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
           Select Case SAPData.AnalysisCase(newCase).casetype
             ' Combos always count as stepped. The case type sets used here and in the next four
             ' properties do not overlap, so at most one of IsStepNumber, IsModeNumber,
@@ -538,9 +538,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsModeNumber() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
           Select Case SAPData.AnalysisCase(newCase).casetype
             Case 3, 10
               Return True
@@ -558,9 +558,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsTimeStep() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
           Select Case SAPData.AnalysisCase(newCase).casetype
             Case 5, 6, 7, 8
               Return True
@@ -578,9 +578,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsFrequency() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
           Select Case SAPData.AnalysisCase(newCase).casetype
             Case 11
               Return True
@@ -598,9 +598,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsRMS() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
+      Dim comboNumber As Integer
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
           Select Case SAPData.AnalysisCase(newCase).casetype
             Case 12
               Return True
@@ -618,10 +618,10 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   Public ReadOnly Property IsNotModalCase() As Boolean
     Get
       Dim newCase As Integer
-      Dim newStep As Integer
+      Dim comboNumber As Integer
       ' Returns True when the name does not resolve, so only case type 3 gives False.
-      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-        If (newStep = 0) Then
+      If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+        If (comboNumber = 0) Then
           Select Case SAPData.AnalysisCase(newCase).casetype
             Case 3
               Return False
@@ -944,7 +944,7 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
 
 #End Region
 
-#Region " Common Evemt Handlers and Methods "
+#Region " Common Event Handlers and Methods "
 
   ''' <summary>
   ''' Only the staged construction label depends on the step number, so other case types need no
@@ -952,8 +952,8 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   ''' </summary>
   Private Sub StepNumberPropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
     Dim newCase As Integer
-    Dim newStep As Integer
-    If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0 AndAlso _
+    Dim comboNumber As Integer
+    If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0 AndAlso _
             SAPData.AnalysisCase(newCase).casetype = 2 AndAlso _
             SAPData.AnalysisCase(newCase).atype = 3) Then
       OnPropertyChanged(cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, String)(Function(obj) obj.StagedConstructionStepLabel))
@@ -994,7 +994,7 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
       End If
     Next i
 
-    'Attempt to set _SelectedName based on selectedName.  If you cannot find selectedName in the list, than set it to the saved name,
+    'Attempt to set _SelectedCaseComboName based on desiredSelectedName.  If you cannot find desiredSelectedName in the list, than set it to the saved name,
     'and if that is not in the list then set it to the first name in the list.
     If (_CaseComboNameList.Count > 0) Then
       Dim newSelectedName As String = ""
@@ -1016,7 +1016,7 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
         If (_FormLoading) Then
           _SelectedCaseComboName = _CaseComboNameList(0)
         Else
-          Me.SelectedCaseComboName = _CaseComboNameList(0)    'NOTE that this automatically calls a property change for _SelectedName and all the other boolean properties derived from _SelectedName.
+          Me.SelectedCaseComboName = _CaseComboNameList(0)    'NOTE that this automatically calls a property change for _SelectedCaseComboName and all the other boolean properties derived from _SelectedCaseComboName.
         End If
       End If
     Else
@@ -1064,7 +1064,7 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
 
   ''' <summary>
   ''' Moves the value of the selected analysis case by one output step and keeps it within j1Step
-  ''' to j2Step. Combos are never moved, because the branch requires newStep = 0.
+  ''' to j2Step. Combos are never moved, because the branch requires comboNumber = 0.
   ''' </summary>
   Private Sub MoveUpDown(ByVal offset As Integer)
 
@@ -1078,8 +1078,8 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
     End If
 
     Dim newCase As Integer
-    Dim newStep As Integer
-    If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep) AndAlso newStep = 0) Then
+    Dim comboNumber As Integer
+    If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber) AndAlso comboNumber = 0) Then
       Dim stepIndex As Integer
       Select Case SAPData.AnalysisCase(newCase).casetype
         Case 1, 2, 4, 9, 13, 14
@@ -1157,9 +1157,9 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
   ''' </summary>
   Protected Sub SetMultiValueTypeWhenNewCaseComboSelected()
     Dim newCase As Integer
-    Dim newStep As Integer
-    If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, newStep)) Then
-      If (newStep = 0) Then
+    Dim comboNumber As Integer
+    If (CallBackDefinitions.GetCaseOrCombo(_SelectedCaseComboName, newCase, comboNumber)) Then
+      If (comboNumber = 0) Then
         Select Case SAPData.AnalysisCase(newCase).casetype
           ' Case types 1 and 14 restart at step 1, and type 12 restarts RMS at 1.0.
           Case 1
@@ -1292,22 +1292,22 @@ Public MustInherit Class ViewModelBaseDisplayWithCaseComboSelection
     Dim type As Type = GetType(ViewModelBaseDisplayWithCaseComboSelection)
     Select Case propertyName
       Case "PhaseAngle"
-        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj2) obj2.PhaseAngle), GetSavedPhaseAngle(), _PhaseAngle)
+        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj) obj.PhaseAngle), GetSavedPhaseAngle(), _PhaseAngle)
         Return True
       Case "StepNumber"
-        SetTextBoxInteger(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueInteger)(Function(obj2) obj2.StepNumber), GetSavedStepNumber(), _StepNumber)
+        SetTextBoxInteger(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueInteger)(Function(obj) obj.StepNumber), GetSavedStepNumber(), _StepNumber)
         Return True
       Case "ModeNumber"
-        SetTextBoxInteger(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueInteger)(Function(obj2) obj2.ModeNumber), GetSavedModeNumber(), _ModeNumber)
+        SetTextBoxInteger(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueInteger)(Function(obj) obj.ModeNumber), GetSavedModeNumber(), _ModeNumber)
         Return True
       Case "TimeStep"
-        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj2) obj2.TimeStep), GetSavedTimeStep(), _TimeStep)
+        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj) obj.TimeStep), GetSavedTimeStep(), _TimeStep)
         Return True
       Case "Frequency"
-        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj2) obj2.Frequency), GetSavedFrequency(), _Frequency)
+        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj) obj.Frequency), GetSavedFrequency(), _Frequency)
         Return True
       Case "RMS"
-        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj2) obj2.RMS), GetSavedRMS(), _RMS)
+        SetTextBoxDouble(oneTextBox, propertyName, type, cReflectionHelper.GetPropertyName(Of ViewModelBaseDisplayWithCaseComboSelection, cValueDouble)(Function(obj) obj.RMS), GetSavedRMS(), _RMS)
         Return True
     End Select
     Return False
