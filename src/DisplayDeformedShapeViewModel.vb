@@ -852,10 +852,10 @@ Public Class DisplayDeformedShapeViewModel
     ''' </summary>
     Private Sub ResetFormToCurrentWindowSettings()
 
-        Dim bIsCaseName As String = ""
+        Dim caseComboName As String = ""
         Dim isPhaseAngle As Boolean
         Dim currentPhaseAngle As Double
-        Dim defaultMultiValueType As eMultiValueType
+        Dim currentMultiValueType As eMultiValueType
         Dim currentStepNumber As Integer
 
         Dim currentScalingType As eScalingType
@@ -871,11 +871,11 @@ Public Class DisplayDeformedShapeViewModel
         Dim CMin As Double
         Dim CMax As Double
 
-        CallBackDefinitions.GetCurrentDisplayDeformedShape(bIsCaseName, isPhaseAngle, currentPhaseAngle, defaultMultiValueType, currentStepNumber, _
+        CallBackDefinitions.GetCurrentDisplayDeformedShape(caseComboName, isPhaseAngle, currentPhaseAngle, currentMultiValueType, currentStepNumber, _
                                     currentScalingType, currentScaleFactor, wireShadow, cubicCurve, drawContours, _
                                     continuousContours, contourComponent, isContourRangeAuto, CMin, CMax)
 
-        _SelectedCaseComboName = bIsCaseName
+        _SelectedCaseComboName = caseComboName
 
         _SteadyStateType = eSteadyStateType.Magnitude
         If isPhaseAngle Then
@@ -884,7 +884,7 @@ Public Class DisplayDeformedShapeViewModel
 
         _PhaseAngle.Value = currentPhaseAngle
 
-        _MultiValueType = defaultMultiValueType
+        _MultiValueType = currentMultiValueType
         _StepNumber.Value = 1
         _ModeNumber.Value = 1
         _TimeStep.Value = 0.0

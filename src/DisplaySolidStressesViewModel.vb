@@ -600,9 +600,9 @@ Public Class DisplaySolidStressesViewModel
                 End If
             End If
             Dim Phaserequired As Boolean = SavedSteadyStateType = ViewModelBaseDisplayWithCaseComboSelection.eSteadyStateType.PhaseAngle
-            ' Number stays 1 for combos (combo <> 0) and whenever the multi-value type is not
-            ' Steps; only a single case shown by steps gets a specific number.
-            Dim Number As Integer = 1
+            ' stepNumberToShow stays 1 for combos (combo <> 0) and whenever the multi-value type is
+            ' not Steps; only a single case shown by steps gets a specific number.
+            Dim stepNumberToShow As Integer = 1
             Dim casenum, combo As Integer
             If CallBackDefinitions.GetCaseOrCombo(SavedSelectedCaseComboName, casenum, combo) Then
                 If SavedMultiValueType = ViewModelBaseDisplayWithCaseComboSelection.eMultiValueType.Steps AndAlso combo = 0 Then
@@ -611,15 +611,15 @@ Public Class DisplaySolidStressesViewModel
                     ' step, frequency or RMS value to a step number for that case.
                     Select Case SAPData.AnalysisCase(casenum).casetype
                         Case 1, 2, 4, 9, 13
-                            Number = SavedStepNumber
+                            stepNumberToShow = SavedStepNumber
                         Case 3, 10
-                            Number = SavedModeNumber
+                            stepNumberToShow = SavedModeNumber
                         Case 5, 6, 7, 8
-                            Number = CallBackDefinitions.ConvertCaseXToStepNumber(casenum, SavedTimeStep)
+                            stepNumberToShow = CallBackDefinitions.ConvertCaseXToStepNumber(casenum, SavedTimeStep)
                         Case 11
-                            Number = CallBackDefinitions.ConvertCaseXToStepNumber(casenum, SavedFrequency)
+                            stepNumberToShow = CallBackDefinitions.ConvertCaseXToStepNumber(casenum, SavedFrequency)
                         Case 12
-                            Number = CallBackDefinitions.ConvertCaseXToStepNumber(casenum, SavedRMS)
+                            stepNumberToShow = CallBackDefinitions.ConvertCaseXToStepNumber(casenum, SavedRMS)
                     End Select
                 End If
                 ' A User range whose saved min and max are both 0.0 is switched to Auto, and the
@@ -643,7 +643,7 @@ Public Class DisplaySolidStressesViewModel
                     CRauto = False
                 End If
                 CallBackDefinitions.DisplaySolidStresses(SavedSelectedCaseComboName, Phaserequired, SavedPhaseAngle, _
-                                                      SavedMultiValueType, Number, CRauto, SavedContourMin, SavedContourMax, _
+                                                      SavedMultiValueType, stepNumberToShow, CRauto, SavedContourMin, SavedContourMax, _
                                                       SavedStressAveraging, SavedShowDeformedShape, _
                                                       SavedShowContinuousContours, SavedComponentStress, SavedShowSMaxAndSMidAndSMinAsArrows)
                 ' Runs after the display call so the flag reflects the window this call has just
@@ -828,14 +828,14 @@ Public Class DisplaySolidStressesViewModel
         Dim ContourRangeAuto As Boolean
         Dim ContourMin, ContourMax As Double
         Dim StressAveraging As eStressAveraging
-        Dim ShowDeformedShape, ShowContiuousContours As Boolean
+        Dim ShowDeformedShape, ShowContinuousContours As Boolean
         Dim ComponentStress As eComponentStress
         Dim ShowSMaxAndSMidAndSMinAsArrows As Boolean
         ' The call fills every local through its by-reference arguments. CaseComboName starts as
         ' "" so a window without a case leaves an empty name.
         CallBackDefinitions.GetCurrentDisplaySolidStresses(CaseComboName, PhaseAngleRequired, PhaseAngleValue, _
                                                MultiValueType, StepNumber, ContourRangeAuto, ContourMin, ContourMax, _
-                                               StressAveraging, ShowDeformedShape, ShowContiuousContours, _
+                                               StressAveraging, ShowDeformedShape, ShowContinuousContours, _
                                                ComponentStress, ShowSMaxAndSMidAndSMinAsArrows)
         _SelectedCaseComboName = CaseComboName
         _SteadyStateType = eSteadyStateType.Magnitude
@@ -884,7 +884,7 @@ Public Class DisplaySolidStressesViewModel
         _ContourMax.Value = ContourMax
         _StressAveraging = StressAveraging
         _ShowDeformedShape = ShowDeformedShape
-        _ShowContinuousContours = ShowContiuousContours
+        _ShowContinuousContours = ShowContinuousContours
         _ComponentStress = ComponentStress
         _ShowSMaxAndSMidAndSMinAsArrows = ShowSMaxAndSMidAndSMinAsArrows
         OnPropertyChangedForReset()
