@@ -258,7 +258,7 @@ Public Class AssignFrameHingeOverwritesViewModel : Inherits ViewModelBaseAssign
             Return False
         End If
 
-        Dim sView = GetType(CSIMDIForm.SAP2000Form.S_HingeOverwrites)
+        Dim parentObjectType = GetType(CSIMDIForm.SAP2000Form.S_HingeOverwrites)
 
         Select Case propertyName
             ' This literal must match the view model's property name. Only RelativeLength is
@@ -266,8 +266,8 @@ Public Class AssignFrameHingeOverwritesViewModel : Inherits ViewModelBaseAssign
             Case "RelativeLength"
                 ' Links this field to AutoSubdivideRelLength on S_HingeOverwrites, with
                 ' SavedRelativeLength passed along with it.
-                Dim propertyNameInView = cReflectionHelper.GetPropertyName(Of CSIMDIForm.SAP2000Form.S_HingeOverwrites, Double)(Function(obj) obj.AutoSubdivideRelLength)
-                SetTextBoxDouble(oneTextBox, propertyName, sView, propertyNameInView, SavedRelativeLength, _RelativeLength)
+                Dim propertyId = cReflectionHelper.GetPropertyName(Of CSIMDIForm.SAP2000Form.S_HingeOverwrites, Double)(Function(obj) obj.AutoSubdivideRelLength)
+                SetTextBoxDouble(oneTextBox, propertyName, parentObjectType, propertyId, SavedRelativeLength, _RelativeLength)
                 Return True
             Case Else
                 Return False

@@ -193,7 +193,7 @@ Public Class AssignFrameHingesViewModel
     ''' </summary>
     ''' <value>
     ''' This property is two-way bound to the grid through SelectionUnit="FullRow" and SelectedIndex="{Binding SelectedRowIndex,Mode=TwoWay}"
-    ''' This property is one-way bound to the following from the Grid through the SelectedCellsChanged event: $(this).ViewModel.CurrentRowIndexChanged"
+    ''' This property is one-way bound to the following from the Grid through the SelectionChanged event: HingeGrid_SelectionChanged calls CurrentRowIndexChanged
     ''' </value>
     Public Property SelectedRowIndex As Integer
         Get
@@ -603,34 +603,34 @@ Public Class AssignFrameHingesViewModel
 
     Private Sub CheckItemList()
         'This routine is called when the hinge properties are changed.
-        'myFrameHingeAssign and _ItemList can have hinge both that are properly deleted in SAPGlobal.HingeProp and hinges that are
+        '_FrameHingeAssign and _ItemList can have hinge both that are properly deleted in SAPData.HingeProp and hinges that are
         'not properly deleted and just set to not alive.
-        'This routine removes hinges that are not alive from myFrameHinge and _ItemList.
+        'This routine removes hinges that are not alive from _FrameHingeAssign and _ItemList.
         Dim saveSelectedRowIndex = _SelectedRowIndex
         ' These flags start True and are set to False when a problem is found. False for
-        ' propDeleted means at least one assigned property is no longer alive. False for
-        ' propNameDifferent means a row name no longer matches its property name.
-        Dim propDeleted As Boolean = True
-        Dim propNameDifferent As Boolean = True
+        ' allPropsAlive means at least one assigned property is no longer alive. False for
+        ' allNamesMatch means a row name no longer matches its property name.
+        Dim allPropsAlive As Boolean = True
+        Dim allNamesMatch As Boolean = True
         For hinge As Integer = 1 To _FrameHingeAssign.nhinge
             Dim ipropass As Integer = _FrameHingeAssign.Hinge(hinge).ipropass
             If ipropass > 0 Then
                 If SAPData.HingeProp(ipropass).alive = False Then
-                    propDeleted = False
+                    allPropsAlive = False
                 End If
                 If Not SAPData.HingeProp(ipropass).name = _ItemList(hinge-1).Name Then
-                    propNameDifferent = False
+                    allNamesMatch = False
                 End If
             End If
         Next
         ' FillItemList rebuilds the rows from _FrameHingeAssign, so relative distances edited in
         ' the grid are copied back first. Without this copy, those edits would be lost.
-        If propDeleted = False Or propNameDifferent = False Then
+        If allPropsAlive = False Or allNamesMatch = False Then
             'Set the relative distances in _FrameHingeAssign to the relative distances in _ItemList which may have been changed from the user.
             For hinge As Integer = 1 To _FrameHingeAssign.nhinge
                 _FrameHingeAssign.Hinge(hinge).drel = _ItemList(hinge-1).RelativeDistance
             Next
-            If propDeleted = False Then
+            If allPropsAlive = False Then
                 'Delete one or more hinges from _FrameHingeAssign that use deleted hinge properties.
                 Dim savFrameHingeAssign As S_FrameHingeAssign = _FrameHingeAssign.Clone
                 Dim okHingeList As List(Of Integer) = New List(Of Integer)()
@@ -799,7 +799,7 @@ Public Class AssignFrameHingesViewModel
     Private Sub Delete()
         Dim selectIdx = _SelectedRowIndex
         If selectIdx >= 0 Then
-            'Delete the selected item from myFrameHinge and _ItemList.
+            'Delete the selected item from _FrameHingeAssign and _ItemList.
             'Copy the items to be deleted to the item before them.
             For Idx As Integer = selectIdx + 2 To _FrameHingeAssign.nhinge
                 _FrameHingeAssign.Hinge(Idx-1) = _FrameHingeAssign.Hinge(Idx).Clone
