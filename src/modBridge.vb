@@ -76,25 +76,24 @@ Module modBridge
 
         'Compute the min coordinates in global
         Xmax = -1.0E+30#
-        ' Despite the names, YminGlobal collects the largest y and Ymax the smallest. The first
-        ' point scanned replaces each sentinel.
-        YminGlobal = -1.0E+30#
+        ' The first point scanned replaces each sentinel.
+        Ymax = -1.0E+30#
         XminGlobal = 1.0E+30#
-        Ymax = 1.0E+30#
+        YminGlobal = 1.0E+30#
 
         'Compute the min and max coordinates in global
         For k As Integer = 1 To layout.NumberBridgeLayoutPoints
             With layoutPointsGL(k)
                 If .x > Xmax Then Xmax = .x
-                If .y > YminGlobal Then YminGlobal = .y
+                If .y > Ymax Then Ymax = .y
                 If .x < XminGlobal Then XminGlobal = .x
-                If .y < Ymax Then Ymax = .y
+                If .y < YminGlobal Then YminGlobal = .y
             End With
         Next
 
         'Compute the spans in global
         width = Xmax - XminGlobal
-        depth = YminGlobal - Ymax
+        depth = Ymax - YminGlobal
 
         If width = 0 Then width = 1
         ' width is exactly -2E30 only when both sentinels were left in place, that is, when no
@@ -217,21 +216,21 @@ Module modBridge
         Xmax = layoutPointsGL(layout.NumberBridgeLayoutPoints).station
         ' The station span is taken from the first and last points rather than from a scan, so
         ' points must be in increasing station order. Only z is scanned for its range.
-        YminGlobal = -1.0E+30#
+        Ymax = -1.0E+30#
         XminGlobal = layoutPointsGL(1).station
-        Ymax = 1.0E+30#
+        YminGlobal = 1.0E+30#
 
         'Compute the min and max coordinates in global
         For k As Integer = 1 To layout.NumberBridgeLayoutPoints
             With layoutPointsGL(k)
-                If .z > YminGlobal Then YminGlobal = .z
-                If .z < Ymax Then Ymax = .z
+                If .z > Ymax Then Ymax = .z
+                If .z < YminGlobal Then YminGlobal = .z
             End With
         Next
 
         'Compute the spans in global
         width = Xmax - XminGlobal
-        depth = YminGlobal - Ymax
+        depth = Ymax - YminGlobal
 
         If width = 0 Then width = 1
         If width = -2 * 10 ^ 30.0# Then width = 1
