@@ -100,7 +100,7 @@ Namespace ZENLELIX.Core.UI
         ''' <summary>
         ''' The unit type on member, or None where it has none.
         ''' </summary>
-        Public Shared Function [Of](ByVal member As Reflection.MemberInfo) As cDisplayUnit.eType
+        Public Shared Function GetUnitType(ByVal member As Reflection.MemberInfo) As cDisplayUnit.eType
             Dim found = CType(GetCustomAttribute(member, GetType(UnitTypeAttribute)), UnitTypeAttribute)
             Return If(found Is Nothing, cDisplayUnit.eType.None, found.UnitType)
         End Function

@@ -161,14 +161,14 @@ Namespace ZENLELIX.Core.UI
         Protected Sub SetTextBoxDouble(ByVal oneTextBox As TextBox, ByVal propertyName As String, ByVal ownerType As Type, ByVal ownerProperty As String,
                                        ByVal savedValue As Double, ByRef value As cValueDouble)
             Dim member As Reflection.MemberInfo = ownerType.GetMember(ownerProperty)(0)
-            value = New cValueDouble(savedValue, UnitTypeAttribute.Of(member))
+            value = New cValueDouble(savedValue, UnitTypeAttribute.GetUnitType(member))
             BindTextBox(oneTextBox, propertyName, member)
         End Sub
 
         Protected Sub SetTextBoxInteger(ByVal oneTextBox As TextBox, ByVal propertyName As String, ByVal ownerType As Type, ByVal ownerProperty As String,
                                         ByVal savedValue As Integer, ByRef value As cValueInteger)
             Dim member As Reflection.MemberInfo = ownerType.GetMember(ownerProperty)(0)
-            value = New cValueInteger(savedValue, UnitTypeAttribute.Of(member))
+            value = New cValueInteger(savedValue, UnitTypeAttribute.GetUnitType(member))
             BindTextBox(oneTextBox, propertyName, member)
         End Sub
 
@@ -204,7 +204,7 @@ Namespace ZENLELIX.Core.UI
                                                    ByRef columnInfo As cDataGridColumnInfo, ByVal header As String,
                                                    Optional ByVal alignment As TextAlignment = TextAlignment.Left,
                                                    Optional ByVal enabledStatus As eEnabledStatus = eEnabledStatus.True)
-            columnInfo = New cDataGridColumnInfo(propertyName, header, UnitTypeAttribute.Of(rowType.GetMember(rowProperty)(0)), enabledStatus <> eEnabledStatus.False)
+            columnInfo = New cDataGridColumnInfo(propertyName, header, UnitTypeAttribute.GetUnitType(rowType.GetMember(rowProperty)(0)), enabledStatus <> eEnabledStatus.False)
             oneDataGridColumn.Header = header
             Dim cell As New FrameworkElementFactory(GetType(TextBlock))
             cell.SetBinding(TextBlock.TextProperty, New Binding(rowProperty))
